@@ -1,0 +1,2 @@
+Namespace Utility
+End Namespace
