@@ -16,13 +16,13 @@ Public Class BadTagLineItem
     Public Sub New(ByVal TagId As String, ByVal ErrMsg As String)
         mTagId = TagId
         Dim RfidTag As EPCEncoding = Nothing
-        Dim Success = EPCEncodingFactory.TryCreate(TagId, RfidTag)
+        Dim Success = SerializationHelper.CreateTag(TagId, RfidTag)
 
         If (RfidTag IsNot Nothing) Then
             If (TypeOf RfidTag Is SGTIN96) Then
-                mTagId = TryCast(RfidTag, SGTIN96).HexString
+                mTagId = SerializationHelper.WriteTag(RfidTag)
             Else
-                mTagId = RfidTag.HexString
+                mTagId = SerializationHelper.WriteTag(RfidTag)
             End If
         End If
 

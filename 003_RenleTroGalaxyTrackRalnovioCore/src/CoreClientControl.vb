@@ -158,12 +158,12 @@ Public Class CoreClientControl : Inherits ThreadManager
         Try
             If IsConnected Then
                 SyncLock m_Client
-                    reply = m_Client.verifyOrder(m_AuthToken, OrderNumber)
+                    reply = m_Client.GetOrderInformation(m_AuthToken, OrderNumber)
 
                     ' A verify failure may mean the token went stale; one re-login and one retry
                     ' are made, never more.
                     If reply.ErrCode = ErrorCode.ORDER_VERIFY_FAILURE Then
-                        If Login() Then reply = m_Client.verifyOrder(m_AuthToken, OrderNumber)
+                        If Login() Then reply = m_Client.GetOrderInformation(m_AuthToken, OrderNumber)
                     End If
 
                 End SyncLock
@@ -191,10 +191,10 @@ Public Class CoreClientControl : Inherits ThreadManager
         Try
             If IsConnected Then
                 SyncLock m_Client
-                    reply = m_Client.fulfillOrder(m_AuthToken, Order)
+                    reply = m_Client.LogOrderFulfillment(m_AuthToken, Order)
                     If reply.ErrCode = ErrorCode.ORDER_FULFILL_FAILURE Then
                         ' A fulfil failure is retried once after a fresh login.
-                        If Login() Then reply = m_Client.fulfillOrder(m_AuthToken, Order)
+                        If Login() Then reply = m_Client.LogOrderFulfillment(m_AuthToken, Order)
                     End If
                 End SyncLock
             Else
@@ -217,11 +217,11 @@ Public Class CoreClientControl : Inherits ThreadManager
         Try
             If IsConnected Then
                 SyncLock m_Client
-                    reply = m_Client.getTagInfoByTagTID(m_AuthToken, TagTID)
+                    reply = m_Client.GetTagInfo(m_AuthToken, TagTID)
                     If reply.ErrCode = ErrorCode.AUTHENTICATION_FAILURE Then
                         ' Only an authentication failure triggers the single re-login and retry
                         ' here.
-                        If Login() Then reply = m_Client.getTagInfoByTagTID(m_AuthToken, TagTID)
+                        If Login() Then reply = m_Client.GetTagInfo(m_AuthToken, TagTID)
                     End If
                 End SyncLock
             Else
@@ -288,6 +288,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                         tm = Stopwatch.StartNew
                     End If
                     If Not IsConnected Then
+                        secondary_pulse = MAIN_PULSE
                         ' Only the connected-to-disconnected transition raises the event and
                         ' restarts the retry timer, so listeners hear of a drop once.
                         If connected Then
@@ -312,7 +313,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                                 'Inform application of current security level
                                 RaiseEvent AuthenticationChanged(Me, m_CoreAuthRsp)
 
-                                If m_CoreAuthRsp.Success Then
+                                If Not m_CoreAuthRsp.Success Then
                                     Select Case m_CoreAuthRsp.ErrCode
                                         Case ErrorCode.EXPIRED
                                             m_RetryInterval = 600000 '10 minutes
@@ -408,7 +409,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                     ' Logout is sent only while the channel is open and the last login succeeded,
                     ' since only then is m_AuthToken valid.
                     If IsConnected Then
-                        m_Client.logout(m_AuthToken)
+                        m_Client.StationLogOff(m_AuthToken)
                     End If
 
                     m_Client.Close()
@@ -448,7 +449,7 @@ Public Class CoreClientControl : Inherits ThreadManager
             Dim loginRspType As ErrorCode = m_CoreAuthRsp.ErrCode
 
             SyncLock m_CoreAuthRsp
-                m_CoreAuthRsp = m_Client.login(m_SwDb)
+                m_CoreAuthRsp = m_Client.AuthenticateStation(m_SwDb)
 
                 rtnVal = m_CoreAuthRsp.Success
 
@@ -484,9 +485,9 @@ Public Class CoreClientControl : Inherits ThreadManager
 
                 ' An authentication failure gets one re-login and one resend; any exception asks
                 ' ThreadMain to rebuild the connection.
-                If m_Client.refuire(m_AuthToken, m_StationStatus).ErrCode = ErrorCode.AUTHENTICATION_FAILURE Then
+                If m_Client.SetStationStatus(m_AuthToken, m_StationStatus).ErrCode = ErrorCode.AUTHENTICATION_FAILURE Then
                     If Login() Then
-                        m_Client.refuire(m_AuthToken, m_StationStatus)
+                        m_Client.SetStationStatus(m_AuthToken, m_StationStatus)
                     End If
                 End If
             End If

@@ -59,6 +59,12 @@ Public MustInherit Class CoreMessage
         End Get
     End Property
 
+    Public ReadOnly Property Success() As Boolean
+        Get
+            Return Not IsError
+        End Get
+    End Property
+
     Public ReadOnly Property IsTxError() As Boolean
         Get
             Return (If(ErrCode < ErrorCode.TX_ERROR, 1, 0) = ErrorCode.TX_ERROR)

@@ -6,15 +6,23 @@ Imports RenleTro.GS1
 ''' Every operation except AuthenticateStation and GetVersion takes the AuthToken string as its
 ''' first argument.
 ''' </summary>
+<ServiceContract>
 Public Interface ICoreService
+    <OperationContract>
     Function AuthenticateStation(ActToken As ActivationToken) As CoreAuthResponse
+    <OperationContract>
     Function GetVersion() As String
+    <OperationContract>
     Sub StationLogOff(AuthToken As String)
 
+    <OperationContract>
     Function GetOrderInformation(AuthToken As String, CustomerOrderNo As String) As CoreOrderResponse
+    <OperationContract>
     Function LogOrderFulfillment(AuthToken As String, Order As GalaxyOrder) As CoreResponse
 
+    <OperationContract>
     Function SetStationStatus(AuthToken As String, Status As StationStatus) As CoreResponse
+    <OperationContract>
     Function GetTagInfo(AuthToken As String, TagTID As String) As TagInfoResponse
 
 End Interface

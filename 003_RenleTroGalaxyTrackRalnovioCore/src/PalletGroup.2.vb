@@ -8,7 +8,7 @@ Public Class PalletGroup
     Public StartTime As Date
     ''' <summary>
     ''' The order is held by reference and never copied. Clear resets its scanned quantities,
-    ''' and clones share it, so every group built on this order sees the same ScannedQty counts.
+    ''' and clones share it, so every group built on this order sees the same QtyScanned counts.
     ''' </summary>
     Private mCurOrder As RalnovioOrder
     ''' <summary>
@@ -117,23 +117,23 @@ Public Class PalletGroup
     ''' <param name="TagObs">The pallet tag to add to list</param>
     ''' <returns>0=success, 1=Duplicate Tag, 2=Bad Tag, 3=Overage</returns>
     Public Function AddTag(ByVal TagObs As TagObservation, ByRef ItemNumber As String) As Integer
-        Dim RetVal As Integer = 0
+        Dim RetVal As Integer = 2
 
         ' A TID already present in either list returns 1 and changes neither list nor any
         ' count.
         If Not Me.ContainsTag(TagObs.TagTID) Then
 
             ' A tag without a GTIN never touches the order's scanned quantities.
-            If Not (TagObs.GTIN Is Nothing) Then
+            If TagObs.GTINVal <> 0 Then
                 ' Look at ItemList to make sure the GTIN is in there.
-                If (mCurOrder.ContainsItem(TagObs.GTIN)) Then
+                If (mCurOrder.ContainsItem(TagObs.GTINVal)) Then
 
                     mPalletLineItems.Add(TagObs.TagTID, TagObs)
-                    Dim CurItemQty = mCurOrder.GetItem(TagObs.GTIN)
-                    ' Each accepted tag adds exactly one, so an item's ScannedQty equals the
+                    Dim CurItemQty = mCurOrder.GetItem(TagObs.GTINVal)
+                    ' Each accepted tag adds exactly one, so an item's QtyScanned equals the
                     ' accepted tags for its GTIN since the last Clear.
-                    CurItemQty.ScannedQty += 1
-                    ItemNumber = mCurOrder.GetItem(TagObs.GTIN).ItemNumber
+                    CurItemQty.QtyScanned += 1
+                    ItemNumber = mCurOrder.GetItem(TagObs.GTINVal).ItemNumber
                     ' Writes onto the caller's TagObservation object, not a copy.
                     TagObs.PickListNumber = mCurOrder.PickListNumber
                     TagObs.ItemNumber = ItemNumber
@@ -141,7 +141,7 @@ Public Class PalletGroup
                 End If
             End If
 
-            If (RetVal = 0) Then
+            If (RetVal = 2) Then
                 TagObs.PickListNumber = mCurOrder.PickListNumber
                 mBadTagList.Add(TagObs.TagTID, TagObs)
             End If
@@ -166,7 +166,7 @@ Public Class PalletGroup
         Dim NewOne As PalletGroup
 
         ' The clone gets new lists holding the same TagObservation objects and the same order.
-        ' Adding tags to the clone still raises the original's ScannedQty.
+        ' Adding tags to the clone still raises the original's QtyScanned.
         NewOne = New PalletGroup(Me.mCurOrder)
         NewOne.StartTime = Me.StartTime
 

@@ -18,7 +18,7 @@ Public Class RalnovioOrder
         If (Me.ItemList Is Nothing) Then Return False
 
         For Each CurItem In Me.ItemList
-            If (CurItem.GTIN = UPC) Then Return True
+            If (CurItem.ItemUPC = UPC) Then Return True
         Next CurItem
 
         Return False
@@ -28,7 +28,7 @@ Public Class RalnovioOrder
         If (Me.ItemList Is Nothing) Then Return Nothing
 
         For Each CurItem In Me.ItemList
-            If (CurItem.GTIN = UPC) Then Return CurItem
+            If (CurItem.ItemUPC = UPC) Then Return CurItem
         Next CurItem
 
         Return Nothing
@@ -42,7 +42,7 @@ Public Class RalnovioOrder
         ' method does not.
         ShortCount = 0
         For Each CurItem In Me.ItemList
-            ShortCount = ShortCount + CurItem.ShortQty
+            ShortCount = ShortCount + CurItem.ShortCount
         Next CurItem
     End Function
 
@@ -52,7 +52,7 @@ Public Class RalnovioOrder
     Public Function IsComplete() As Boolean
         ' An empty item list counts as complete, so IsShort is false for it.
         For Each CurItem In Me.ItemList
-            If (Not CurItem.IsComplete) Then Return False
+            If (Not CurItem.IsPickedComplete) Then Return False
         Next CurItem
 
         Return True
@@ -67,14 +67,14 @@ Public Class RalnovioOrder
 
     Public Function HasOverShip() As Boolean
         For Each CurItem In Me.ItemList
-            If (CurItem.IsOvershipped) Then Return True
+            If (CurItem.IsOver) Then Return True
         Next CurItem
 
         Return False
     End Function
 
     ''' <summary>
-    ''' Shallow copy. The new list holds the same RalnovioItem objects, so ScannedQty changes
+    ''' Shallow copy. The new list holds the same RalnovioItem objects, so QtyScanned changes
     ''' show in both orders. A Nothing ItemList yields an empty list.
     ''' </summary>
     Public Function Clone() As RalnovioOrder
@@ -93,12 +93,12 @@ Public Class RalnovioOrder
     End Function
 
     ''' <summary>
-    ''' Sets all items ScannedQty to 0
+    ''' Sets all items QtyScanned to 0
     ''' </summary>
     Public Sub ClearScanQty()
         ' Needs a non-Nothing ItemList.
         For Each CurItem In Me.ItemList
-            CurItem.ScannedQty = 0
+            CurItem.QtyScanned = 0
         Next CurItem
     End Sub
 

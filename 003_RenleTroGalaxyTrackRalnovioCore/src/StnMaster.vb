@@ -230,6 +230,15 @@ Public Class StationMaster
    <DataMember(Order:=8)>
    Public SoftwareVersion As String
    '-----------------------------------------------------------------------------------------------------------------------------
+   ''' <summary>
+   ''' The unique ID of this station: the activation key (HOST.SID) it was enrolled with.
+   ''' </summary>
+   Public ReadOnly Property UniqueID() As String
+      Get
+         Return ActivationKey
+      End Get
+   End Property
+   '-----------------------------------------------------------------------------------------------------------------------------
    Public Sub New()
    End Sub
    '-----------------------------------------------------------------------------------------------------------------------------

@@ -4,7 +4,7 @@ Option Explicit On
 Imports RenleTro.GalaxyTrack.Ralnovio.Core
 Imports System
 
-Namespace Global.App.Singletons
+Namespace Global.RenleTro.GalaxyTrack.Ralnovio.Core
     
     '''<summary>
     '''  A strongly-typed resource class, for looking up localized strings, etc.
@@ -45,6 +45,51 @@ Namespace Global.App.Singletons
             Set
                 resourceCulture = value
             End Set
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Core {0}: {1}.
+        '''</summary>
+        Friend ReadOnly Property Error_Message() As String
+            Get
+                Return ResourceManager.GetString("Error_Message", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Core login, token {0}.
+        '''</summary>
+        Friend ReadOnly Property Login_Message() As String
+            Get
+                Return ResourceManager.GetString("Login_Message", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to  | Order {0}.
+        '''</summary>
+        Friend ReadOnly Property Order_Info() As String
+            Get
+                Return ResourceManager.GetString("Order_Info", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to Core reply {0}: {1}.
+        '''</summary>
+        Friend ReadOnly Property Standard_Message() As String
+            Get
+                Return ResourceManager.GetString("Standard_Message", resourceCulture)
+            End Get
+        End Property
+        
+        '''<summary>
+        '''  Looks up a localized string similar to  | Tag {0}.
+        '''</summary>
+        Friend ReadOnly Property Tag_Info() As String
+            Get
+                Return ResourceManager.GetString("Tag_Info", resourceCulture)
+            End Get
         End Property
     End Module
 End Namespace

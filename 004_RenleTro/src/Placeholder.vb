@@ -1,2 +1,0 @@
-Namespace Utility
-End Namespace
