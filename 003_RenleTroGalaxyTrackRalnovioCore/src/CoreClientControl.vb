@@ -288,7 +288,6 @@ Public Class CoreClientControl : Inherits ThreadManager
                         tm = Stopwatch.StartNew
                     End If
                     If Not IsConnected Then
-                        secondary_pulse = MAIN_PULSE
                         ' Only the connected-to-disconnected transition raises the event and
                         ' restarts the retry timer, so listeners hear of a drop once.
                         If connected Then
@@ -351,7 +350,8 @@ Public Class CoreClientControl : Inherits ThreadManager
 
                     ' WaitAny returns early when any of the four events is set, so a status
                     ' change, restart or stop request is handled without waiting out the interval.
-                    If WaitHandle.WaitAny(waitHandles, secondary_pulse, False) = WaitHandle.WaitTimeout Then
+                    ' While not connected the loop pulses at MAIN_PULSE, woken only by a restart or stop.
+                    If WaitHandle.WaitAny(If(connected, waitHandles, {RestartEvent, ThreadStopEvent}), If(connected, secondary_pulse, MAIN_PULSE), False) = WaitHandle.WaitTimeout Then
                         If IsConnected Then
                             RefuireStationStatus()
                         End If
