@@ -101,7 +101,7 @@ Namespace Enumerations
         NA = &H1
         EU = &H2
         KR = &H3
-        IN = &H4
+        [IN] = &H4
         JP = &H5
         PRC = &H6
         EU2 = &H7

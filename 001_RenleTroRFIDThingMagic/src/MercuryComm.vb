@@ -332,7 +332,7 @@ Public Class MercuryComm
         ' The transport must already be open; when it is not, the connection flag is cleared and
         ' nothing is sent. The first command goes out only after a 100 ms pause.
         If _mProtocol.IsOpen Then
-            Threading.Thread.Sleep(100)
+            System.Threading.Thread.Sleep(100)
             ' GetCurrentProgram is the first exchange. If no reply comes back, the transport is
             ' closed and none of the cached reader data below is loaded.
             mConnectionStatus = GetCurrentProgram(mCurrentRunningProgram)
@@ -764,6 +764,12 @@ Public Class MercuryComm
         If Sector <> FlashMemorySector.Sector_1 AndAlso Sector <> FlashMemorySector.Sector_2 Then
             Throw New InvalidArgException("Invalid Flash Sector", "Sector")
         End If
+        Dim Payload As New ByteWriter(BigEndianMode)
+        Payload.WriteDWord(Password)
+        Payload.WriteDWord(StartAddress)
+        Payload.WriteByte(CByte(Sector))
+        Payload.WriteBArray(Data)
+        Cmd.Payload = Payload.ToArray
 
         If TxCmdRxRsp(Cmd, ReceivedFrame) Then
             OpSucess = (ReceivedFrame.Status = StatusCode.Success)
