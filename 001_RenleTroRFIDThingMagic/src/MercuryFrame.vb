@@ -1,7 +1,7 @@
 ''' <summary>
 ''' One frame of the reader module's serial protocol: start byte &HFF, payload length, opcode,
-''' [status, replies only], payload, CRC-16 (CCITT polynomial &H1021, start &HFFFF) over all bytes
-''' from the length on, high byte first.
+''' [status, replies only], payload, CRC-16 (polynomial &H1021, start &HFFFF, see CalcCRC) over all
+''' bytes from the length on, high byte first.
 ''' </summary>
 Public MustInherit Class MercuryFrame
     Public Const SOH As Byte = &HFF
@@ -24,12 +24,18 @@ Public MustInherit Class MercuryFrame
         Return Bytes.ToArray()
     End Function
 
+    ''' <summary>
+    ''' The module's CRC: the bits of the data, high bit first, shifted into a register that starts at
+    ''' &HFFFF and takes the polynomial &H1021 whenever a set bit leaves it. The module's version
+    ''' command checks it: FF 00 03 1D 0C.
+    ''' </summary>
     Public Shared Function CalcCRC(ByVal Data() As Byte, ByVal Offset As Integer, ByVal Count As Integer) As UInt16
         Dim Crc As Integer = &HFFFF
         For I As Integer = Offset To Offset + Count - 1
-            Crc = Crc Xor (CInt(Data(I)) << 8)
-            For Bit As Integer = 1 To 8
-                Crc = If((Crc And &H8000) <> 0, (Crc << 1) Xor &H1021, Crc << 1) And &HFFFF
+            For Bit As Integer = 7 To 0 Step -1
+                Dim Carry As Boolean = (Crc And &H8000) <> 0
+                Crc = ((Crc << 1) Or ((Data(I) >> Bit) And 1)) And &HFFFF
+                If Carry Then Crc = Crc Xor &H1021
             Next
         Next
         Return CUShort(Crc)

@@ -6,7 +6,7 @@ Imports System.Net.Sockets
 
 Public Class ReaderModule
 
-    Public Shared ReadOnly DefaultTagFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(ReaderModule).Assembly.Location), "ReaderTags.txt")
+    Public Shared ReadOnly DefaultTagFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ReaderTags.txt")
 
     Public ReadOnly Property SerialNumber As String = "TM6E19A00042"
     Public ReadOnly Property Port As Integer

@@ -26,8 +26,14 @@ Public Class FieldTag
             Dim Bytes As New ByteWriter()
             Bytes.WriteU16(PC)
             Bytes.WriteU16Array(EPC)
-            Dim Data() As Byte = Bytes.ToArray()
-            Return MercuryFrame.CalcCRC(Data, 0, Data.Length) Xor &HFFFFUS
+            Dim Reg As Integer = &HFFFF
+            For Each B As Byte In Bytes.ToArray()
+                Reg = Reg Xor (CInt(B) << 8)
+                For Bit As Integer = 1 To 8
+                    Reg = If((Reg And &H8000) <> 0, (Reg << 1) Xor &H1021, Reg << 1) And &HFFFF
+                Next
+            Next
+            Return CUShort(Reg Xor &HFFFF)
         End Get
     End Property
 
