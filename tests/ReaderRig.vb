@@ -27,9 +27,9 @@ Public Class ReaderRig
         If Connect Then Comm.ConnectEthernet("127.0.0.1", If(Relayed, Relay.Port, Reader.Port))
     End Sub
 
-    ''' <summary>Keeps only the tag file lines whose TID ends in one of the given endings.</summary>
+    ''' <summary>Puts in the field only the default tags whose TID ends in one of the given endings.</summary>
     Public Sub KeepTags(ParamArray TidEndings() As String)
-        IO.File.WriteAllLines(TagFile, IO.File.ReadAllLines(TagFile).Where(Function(L) L.StartsWith("#") OrElse TidEndings.Any(Function(E) L.Split(" "c)(1).EndsWith(E))))
+        IO.File.WriteAllLines(TagFile, IO.File.ReadAllLines(ReaderModule.DefaultTagFile).Where(Function(L) L.StartsWith("#") OrElse TidEndings.Any(Function(E) L.Split(" "c)(1).EndsWith(E))))
     End Sub
 
     ''' <summary>The EPCs a fresh search finds.</summary>
