@@ -30,7 +30,7 @@ Public Class ReaderModule
     Private ReadOnly mClients As New List(Of TcpClient)
     Private ReadOnly mLock As New Object
 
-    ' Module state; the module is powered from New on, so it outlives connections.
+    ' Module state, from New on; it outlives connections.
     Private mProgram As ProgramCodes = ProgramCodes.Bootloader
     Private mBaudRate As Integer = 9600
     Private mRegion As RegionCodes = RegionCodes.NA
@@ -61,7 +61,7 @@ Public Class ReaderModule
         Acceptor.Start(mListener)
     End Sub
 
-    ''' <summary>Stops listening and drops every connection (the module loses power).</summary>
+    ''' <summary>Stops listening and drops every connection; the module's state stays as it was.</summary>
     Public Sub [Stop]()
         If mListener IsNot Nothing Then mListener.Stop()
         SyncLock mClients
@@ -102,7 +102,7 @@ Public Class ReaderModule
     End Sub
 
     ''' <summary>The module's reply to one command.</summary>
-    Public Function Answer(ByVal Cmd As MercuryFrame) As MercuryRspFrame
+    Private Function Answer(ByVal Cmd As MercuryFrame) As MercuryRspFrame
         Dim Op As MercuryCmds = CType(Cmd.Opcode, MercuryCmds)
         Dim R As New ByteReader(Cmd.Payload)
         Dim W As New ByteWriter()
@@ -214,7 +214,7 @@ Public Class ReaderModule
             If Payload.Length = 8 + Payload(6) AndAlso Payload(7) = MercuryCmds.ReadTagData Then
                 Embedded = ArrayEx.GetSubset(Payload, 8, Payload(6))
             Else
-                Dim Password As UInt32 = R.ReadU32()
+                R.ReadU32() ' access password
                 Tags = Tags.Where(Filter(R, SelectOpt)).ToList()
             End If
         End If
