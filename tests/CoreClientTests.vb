@@ -140,15 +140,19 @@ Public Class CoreClientTests
     <Fact>
     Public Sub Reconnect_AfterTheServiceCameBack()
         StartClient(True)
+        Assert.True(Eventually(Function() Service.StatusReports.Count > 0))
+        Thread.Sleep(500) ' the client now idles in its long wait: only the failed call tells it
         Service.Stop()
         Dim reply As TagInfoResponse = Nothing
         Assert.False(Client.GetTagInfoByTID(KnownTID, reply))
         Assert.True(Eventually(Function() StatusChanges.Contains(False)))
-        Assert.False(Client.IsConnected)
         While StatusChanges.TryDequeue(Nothing)
         End While
+        Thread.Sleep(1000)
+        Assert.DoesNotContain(True, StatusChanges)
+        Assert.False(Client.IsConnected)
         Service.Start(AddressA)
-        Assert.True(Eventually(Function() StatusChanges.Contains(True) AndAlso Client.IsConnected))
+        Assert.True(Eventually(Function() StatusChanges.Contains(True) AndAlso Client.IsConnected, 20000))
         Assert.True(Client.GetTagInfoByTID(KnownTID, reply))
     End Sub
 

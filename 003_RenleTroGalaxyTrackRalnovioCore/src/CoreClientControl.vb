@@ -173,7 +173,7 @@ Public Class CoreClientControl : Inherits ThreadManager
         Catch ex As Exception
             ' On any exception the connection is dropped and ThreadMain reconnects; reply stays
             ' Nothing and is replaced below.
-            Disconnect()
+            RestartEvent.Set()
         End Try
 
         ' Callers always get a non-Nothing reply, so they can read ErrCode and ErrMsg without a
@@ -201,7 +201,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                 reply = New CoreResponse(ErrorCode.AUTHENTICATION_FAILURE, "Core service is not connected.")
             End If
         Catch ex As Exception
-            Disconnect()
+            RestartEvent.Set()
         End Try
 
         If reply Is Nothing Then
@@ -228,7 +228,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                 reply = New TagInfoResponse(ErrorCode.AUTHENTICATION_FAILURE, "Core service is not connected.")
             End If
         Catch ex As Exception
-            Disconnect()
+            RestartEvent.Set()
         End Try
 
         If reply Is Nothing Then
@@ -468,6 +468,7 @@ Public Class CoreClientControl : Inherits ThreadManager
             ' down and rebuild the connection.
             m_LastErrCode = ErrorCode.UNAUTHORIZED
             m_LastErrMsg = ex.Message
+            m_CoreAuthRsp = New CoreAuthResponse(m_LastErrCode, m_LastErrMsg)
 
             'Force new connection setup
             RestartEvent.Set()

@@ -47,10 +47,11 @@ Public Class CoreService
         Next
     End Sub
 
-    ''' <summary>Listens at Address (net.tcp, security mode None).</summary>
+    ''' <summary>Listens at Address (net.tcp, security mode None), on the loopback interface only.</summary>
     Public Sub Start(Address As String)
         m_Host = New ServiceHost(Me)
-        m_Host.AddServiceEndpoint(GetType(ICoreService), New NetTcpBinding(SecurityMode.None), Address)
+        m_Host.AddServiceEndpoint(GetType(ICoreService), New NetTcpBinding(SecurityMode.None), Address,
+                                  New UriBuilder(Address) With {.Host = Net.IPAddress.Loopback.ToString()}.Uri)
         m_Host.Open()
     End Sub
 
@@ -73,15 +74,15 @@ Public Class CoreService
         End SyncLock
     End Function
 
-    Private Sub Keep(Of T)(List As List(Of T), Value As T)
+    Private Sub Keep(Of T)(List As List(Of T), What As String, Value As T)
         SyncLock Me
             List.Add(Value)
         End SyncLock
-        Console.WriteLine("{0:T} {1}", Date.Now, Value)
+        Console.WriteLine("{0:T} {1}: {2}", Date.Now, What, Value)
     End Sub
 
     Public Function AuthenticateStation(ActToken As ActivationToken) As CoreAuthResponse Implements ICoreService.AuthenticateStation
-        Keep(Logins, ActToken)
+        Keep(Logins, "login", ActToken)
         If Not Subscribed Then Return New CoreAuthResponse(ErrorCode.NOT_SUBSCRIBED, "The station has no subscription.")
         If ActToken Is Nothing OrElse String.IsNullOrEmpty(ActToken.Key) Then
             Return New CoreAuthResponse(ErrorCode.AUTHENTICATION_FAILURE, "No station key.")
@@ -103,7 +104,7 @@ Public Class CoreService
             If AuthToken Is Nothing OrElse Not m_Sessions.TryGetValue(AuthToken, station) Then Return
             m_Sessions.Remove(AuthToken)
         End SyncLock
-        Keep(LogOffs, station)
+        Keep(LogOffs, "log-off", station)
     End Sub
 
     Public Function GetOrderInformation(AuthToken As String, CustomerOrderNo As String) As CoreOrderResponse Implements ICoreService.GetOrderInformation
@@ -119,13 +120,13 @@ Public Class CoreService
         If Order Is Nothing OrElse Not m_Orders.ContainsKey(Order.CustOrderNumber.ToString()) Then
             Return New CoreResponse(ErrorCode.ORDER_FULFILL_FAILURE, "Unknown order.")
         End If
-        Keep(Fulfillments, Order)
+        Keep(Fulfillments, "fulfilment", Order)
         Return New CoreResponse()
     End Function
 
     Public Function SetStationStatus(AuthToken As String, Status As StationStatus) As CoreResponse Implements ICoreService.SetStationStatus
         If Not IsKnown(AuthToken) Then Return New CoreResponse(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
-        Keep(StatusReports, Status)
+        Keep(StatusReports, "status", Status)
         Return New CoreResponse()
     End Function
 
