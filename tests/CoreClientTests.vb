@@ -61,7 +61,8 @@ Public Class CoreClientTests
 
     Private Sub StartClient(Subscribed As Boolean)
         StartClient(Subscribed, EncryptSerial("SN-1001", RenleTro.Password.Get()))
-        If Subscribed Then Assert.True(Eventually(Function() StatusChanges.Contains(True)))
+        ' Connected, and idle once the station status that follows each login has arrived.
+        If Subscribed Then Assert.True(Eventually(Function() StatusChanges.Contains(True) AndAlso Service.StatusReports.Count > 0))
     End Sub
 
     <Fact>
@@ -140,7 +141,6 @@ Public Class CoreClientTests
     <Fact>
     Public Sub Reconnect_AfterTheServiceCameBack()
         StartClient(True)
-        Assert.True(Eventually(Function() Service.StatusReports.Count > 0))
         Thread.Sleep(500) ' the client now idles in its long wait: only the failed call tells it
         Service.Stop()
         Dim reply As TagInfoResponse = Nothing

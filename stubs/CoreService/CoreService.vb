@@ -74,12 +74,14 @@ Public Class CoreService
         End SyncLock
     End Function
 
-    Private Sub Keep(Of T)(List As List(Of T), What As String, Value As T)
+    ''' <summary>Keeps what the station sent, and gives the reply that takes it.</summary>
+    Private Function Keep(Of T)(List As List(Of T), What As String, Value As T) As CoreResponse
         SyncLock Me
             List.Add(Value)
         End SyncLock
         Console.WriteLine("{0:T} {1}: {2}", Date.Now, What, Value)
-    End Sub
+        Return New CoreResponse()
+    End Function
 
     Public Function AuthenticateStation(ActToken As ActivationToken) As CoreAuthResponse Implements ICoreService.AuthenticateStation
         Keep(Logins, "login", ActToken)
@@ -107,35 +109,41 @@ Public Class CoreService
         Keep(LogOffs, "log-off", station)
     End Sub
 
-    Public Function GetOrderInformation(AuthToken As String, CustomerOrderNo As String) As CoreOrderResponse Implements ICoreService.GetOrderInformation
-        If Not IsKnown(AuthToken) Then Return New CoreOrderResponse(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
-        If CustomerOrderNo Is Nothing OrElse Not m_Orders.ContainsKey(CustomerOrderNo) Then
-            Return New CoreOrderResponse(ErrorCode.ORDER_VERIFY_FAILURE, "Unknown order.")
+    ''' <summary>
+    ''' The refusal of a call: AUTHENTICATION_FAILURE for a token not handed out, else NotFound when
+    ''' what it asks for is not known here; Nothing when the call goes through.
+    ''' </summary>
+    Private Function Refusal(Of T As {CoreMessage, New})(AuthToken As String, Found As Boolean, NotFound As ErrorCode) As T
+        Dim reply As New T()
+        If Not IsKnown(AuthToken) Then
+            reply.SetError(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
+        ElseIf Not Found Then
+            reply.SetError(NotFound, "Not known to the Core.")
+        Else
+            Return Nothing
         End If
-        Return New CoreOrderResponse(m_Orders(CustomerOrderNo))
+        Return reply
+    End Function
+
+    Public Function GetOrderInformation(AuthToken As String, CustomerOrderNo As String) As CoreOrderResponse Implements ICoreService.GetOrderInformation
+        Dim order As RalnovioOrder = Nothing
+        Dim found = CustomerOrderNo IsNot Nothing AndAlso m_Orders.TryGetValue(CustomerOrderNo, order)
+        Return If(Refusal(Of CoreOrderResponse)(AuthToken, found, ErrorCode.ORDER_VERIFY_FAILURE), New CoreOrderResponse(order))
     End Function
 
     Public Function LogOrderFulfillment(AuthToken As String, Order As GalaxyOrder) As CoreResponse Implements ICoreService.LogOrderFulfillment
-        If Not IsKnown(AuthToken) Then Return New CoreResponse(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
-        If Order Is Nothing OrElse Not m_Orders.ContainsKey(Order.CustOrderNumber.ToString()) Then
-            Return New CoreResponse(ErrorCode.ORDER_FULFILL_FAILURE, "Unknown order.")
-        End If
-        Keep(Fulfillments, "fulfilment", Order)
-        Return New CoreResponse()
+        Dim found = Order IsNot Nothing AndAlso m_Orders.ContainsKey(Order.CustOrderNumber.ToString())
+        Return If(Refusal(Of CoreResponse)(AuthToken, found, ErrorCode.ORDER_FULFILL_FAILURE), Keep(Fulfillments, "fulfilment", Order))
     End Function
 
     Public Function SetStationStatus(AuthToken As String, Status As StationStatus) As CoreResponse Implements ICoreService.SetStationStatus
-        If Not IsKnown(AuthToken) Then Return New CoreResponse(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
-        Keep(StatusReports, "status", Status)
-        Return New CoreResponse()
+        Return If(Refusal(Of CoreResponse)(AuthToken, True, ErrorCode.OK), Keep(StatusReports, "status", Status))
     End Function
 
     Public Function GetTagInfo(AuthToken As String, TagTID As String) As TagInfoResponse Implements ICoreService.GetTagInfo
-        If Not IsKnown(AuthToken) Then Return New TagInfoResponse(ErrorCode.AUTHENTICATION_FAILURE, "Unknown token.")
-        If TagTID Is Nothing OrElse Not m_Tags.ContainsKey(TagTID) Then
-            Return New TagInfoResponse(ErrorCode.ERROR_SENTINEL, "Unknown tag.")
-        End If
-        Return New TagInfoResponse() With {.TagList = New List(Of TagInfo) From {m_Tags(TagTID)}}
+        Dim tag As TagInfo = Nothing
+        Dim found = TagTID IsNot Nothing AndAlso m_Tags.TryGetValue(TagTID, tag)
+        Return If(Refusal(Of TagInfoResponse)(AuthToken, found, ErrorCode.ERROR_SENTINEL), New TagInfoResponse() With {.TagList = New List(Of TagInfo) From {tag}})
     End Function
 
 End Class
