@@ -70,10 +70,14 @@ Public Class CoreClientTests
         StartClient(False)
         Assert.True(Eventually(Function() AuthChanges.Contains(ErrorCode.NOT_SUBSCRIBED)))
         Assert.False(Client.IsConnected)
-        Dim reply As TagInfoResponse = Nothing
-        Assert.False(Client.GetTagInfoByTID(KnownTID, reply))
-        Assert.Equal(ErrorCode.AUTHENTICATION_FAILURE, reply.ErrCode)
-        Assert.Equal("Core service is not connected.", reply.ErrMsg)
+        Dim tagReply As TagInfoResponse = Nothing, orderReply As CoreOrderResponse = Nothing, fulfilReply As CoreResponse = Nothing
+        Assert.False(Client.GetTagInfoByTID(KnownTID, tagReply))
+        Assert.False(Client.GetOrderInformation("5001", orderReply))
+        Assert.False(Client.LogOrderFulfillment(New GalaxyOrder With {.CustOrderNumber = 5001}, fulfilReply))
+        For Each reply As CoreMessage In {tagReply, orderReply, fulfilReply}
+            Assert.Equal(ErrorCode.AUTHENTICATION_FAILURE, reply.ErrCode)
+            Assert.Equal("Core service is not connected.", reply.ErrMsg)
+        Next
         Assert.DoesNotContain(True, StatusChanges)
     End Sub
 
