@@ -1,7 +1,6 @@
 ' Stands in for the Core WCF service: hosts 003's own ICoreService over net.tcp (security mode None)
 ' and answers from CoreData.xml in its folder. It keeps what the station sends it.
 Imports System.IO
-Imports System.Threading
 
 <ServiceBehavior(InstanceContextMode:=InstanceContextMode.Single, ConcurrencyMode:=ConcurrencyMode.Multiple)>
 Public Class CoreService
