@@ -233,7 +233,7 @@ Partial Class frmMain
         'gcCustomerNumber
         '
         Me.gcCustomerNumber.Caption = "Cust Num"
-        Me.gcCustomerNumber.FieldName = "CustomerNumber"
+        Me.gcCustomerNumber.FieldName = "RFCUSNO"
         Me.gcCustomerNumber.Name = "gcCustomerNumber"
         Me.gcCustomerNumber.Visible = True
         Me.gcCustomerNumber.VisibleIndex = 2
@@ -241,7 +241,7 @@ Partial Class frmMain
         'gcCustomer
         '
         Me.gcCustomer.Caption = "Customer"
-        Me.gcCustomer.FieldName = "Customer"
+        Me.gcCustomer.FieldName = "RFCUSNM"
         Me.gcCustomer.Name = "gcCustomer"
         Me.gcCustomer.Visible = True
         Me.gcCustomer.VisibleIndex = 3
@@ -276,7 +276,7 @@ Partial Class frmMain
         'gcTagTID
         '
         Me.gcTagTID.Caption = "Tag TID"
-        Me.gcTagTID.FieldName = "EPCTID"
+        Me.gcTagTID.FieldName = "TagTID"
         Me.gcTagTID.Name = "gcTagTID"
         '
         'gcEPCData
@@ -294,31 +294,31 @@ Partial Class frmMain
         'gcRFITMSEQ
         '
         Me.gcRFITMSEQ.Caption = "RF ITMSEQ"
-        Me.gcRFITMSEQ.FieldName = "RF_STA_ITMSEQ"
+        Me.gcRFITMSEQ.FieldName = "RFITMSEQ"
         Me.gcRFITMSEQ.Name = "gcRFITMSEQ"
         '
         'gcRFPCKDTE
         '
         Me.gcRFPCKDTE.Caption = "RF PCKDTE"
-        Me.gcRFPCKDTE.FieldName = "RF_STA_PCKDTE"
+        Me.gcRFPCKDTE.FieldName = "RFPCKDTE"
         Me.gcRFPCKDTE.Name = "gcRFPCKDTE"
         '
         'gcRFPCKQTY
         '
         Me.gcRFPCKQTY.Caption = "RF PCKQTY"
-        Me.gcRFPCKQTY.FieldName = "RF_STA_PCKQTY"
+        Me.gcRFPCKQTY.FieldName = "RFPCKQTY"
         Me.gcRFPCKQTY.Name = "gcRFPCKQTY"
         '
         'gcRFUSERID
         '
         Me.gcRFUSERID.Caption = "RF USERID"
-        Me.gcRFUSERID.FieldName = "RF_STA_USERID"
+        Me.gcRFUSERID.FieldName = "RFUSERID"
         Me.gcRFUSERID.Name = "gcRFUSERID"
         '
         'gcRFUPC
         '
         Me.gcRFUPC.Caption = "RF UPC"
-        Me.gcRFUPC.FieldName = "RF_UPCNUM"
+        Me.gcRFUPC.FieldName = "RFUPC"
         Me.gcRFUPC.Name = "gcRFUPC"
         '
         'lblErrorStatus

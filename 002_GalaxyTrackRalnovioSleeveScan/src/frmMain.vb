@@ -165,13 +165,13 @@ Public Class frmMain
             Dim response As TagInfoResponse = Nothing
 
             ' The lookup is keyed by EPCTID. The label shows EPCData and EPCTID joined by "@".
-            If (mvarCoreControl.DispatchTagInfoSearch(rfidTags(0).EPCTID, response) = True) Then
+            If (mvarCoreControl.GetTagInfoByTID(rfidTags(0).EPCTID, response) = True) Then
 
                 'If the command completed but the server did not recognize the tag, report it.
-                If (response.HasError) Then
+                If (response.IsError) Then
                     ' Only ERROR_SENTINEL gets a message. Other error codes, or an empty TagList,
                     ' leave the grid cleared and no error text.
-                    If (response.ErrCode = ExceptionErrorCodes.ERROR_SENTINEL) Then
+                    If (response.ErrCode = ErrorCode.ERROR_SENTINEL) Then
                         lblErrorStatus.Text = "TAG NOT RECOGNIZED"
                         Exit Sub
                     End If
@@ -245,18 +245,29 @@ Public Class frmMain
         End If
 
     End Sub
+
+    Private Sub CoreAuthenticationChangedHandler(sender As Object, AuthRsp As CoreAuthResponse)
+        If (InvokeRequired) Then
+            BeginInvoke(New CoreClientControl.AuthenticationChangedDelegate(AddressOf CoreAuthenticationChangedHandler), sender, AuthRsp)
+            Exit Sub
+        End If
+
+        ' The Core's answer to the login (OK, NOT_SUBSCRIBED, EXPIRED, ...).
+        UpdateCoreStatusLED(AuthRsp.ErrCode.ToString())
+
+    End Sub
 #End Region
 
 #Region "CLIENT CORE SERVER COMM"
     Private Sub ConfigureCore(serialNumber As String)
         Try
-            mvarCoreControl = CoreClientControl.Configure(AppConfigControl.ApplicationOptions.CoreUrl, serialNumber, My.Application.Info.Version.ToString())
+            mvarCoreControl = New CoreClientControl(AppConfigControl.ApplicationOptions.CoreUrl, serialNumber, My.Application.Info.Version.ToString())
 
             AddHandler mvarCoreControl.ConnectionStatusChanged, AddressOf MXeCoreStatusChangedHandler
             AddHandler mvarCoreControl.AuthenticationChanged, AddressOf CoreAuthenticationChangedHandler
 
             mvarCoreControl.Connect()
-            mvarCoreControl.SetProcessingState(True, True)
+            mvarCoreControl.SetStationStatus(True, True)
 
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "Exception in InitializeCoreServerComm() - {0}", ex.ToString())
@@ -276,7 +287,7 @@ Public Class frmMain
 
             ' Processing stops before the disconnect. Handlers are detached afterwards so late
             ' Core events do not reach the closed form.
-            mvarCoreControl.SetProcessingState(False, False)
+            mvarCoreControl.SetStationStatus(False, False)
 
             Dim blnDisconnected As Boolean = mvarCoreControl.Disconnect(2000)
 
