@@ -8,7 +8,7 @@ Public Class ReaderModule
 
     Public Shared ReadOnly DefaultTagFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ReaderTags.txt")
 
-    Public ReadOnly Property SerialNumber As String = "TM6E19A00042"
+    Public Property SerialNumber As String = "TM6E19A00042"
     Public ReadOnly Property Port As Integer
     Public Property TagFile As String
     ''' <summary>The two general-purpose inputs, as the module's connector would drive them.</summary>
