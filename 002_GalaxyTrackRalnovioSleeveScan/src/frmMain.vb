@@ -165,7 +165,7 @@ Public Class frmMain
             Dim response As TagInfoResponse = Nothing
 
             ' The lookup is keyed by EPCTID. The label shows EPCData and EPCTID joined by "@".
-            If (mvarCoreControl.GetTagInfoByTID(rfidTags(0).EPCTID, response) = True) Then
+            If (mvarCoreControl.GetTagInfoByTID(rfidTags(0).EPCTID, response) OrElse response IsNot Nothing) Then
 
                 'If the command completed but the server did not recognize the tag, report it.
                 If (response.IsError) Then
