@@ -6,9 +6,9 @@
 set -euo pipefail
 cd "$(dirname "$0")/.."
 out=bin/Debug/net48
-dotnet build -v q -nologo 002_GalaxyTrackRalnovioSleeveScan/src/GalaxyTrackRalnovioSleeveScan.vbproj
-dotnet build -v q -nologo stubs/ThingMagicReader/ThingMagicReader.vbproj
-dotnet build -v q -nologo stubs/CoreService/CoreService.vbproj
+dotnet build -v q -nologo -clp:NoSummary 002_GalaxyTrackRalnovioSleeveScan/src/GalaxyTrackRalnovioSleeveScan.vbproj
+dotnet build -v q -nologo -clp:NoSummary stubs/ThingMagicReader/ThingMagicReader.vbproj
+dotnet build -v q -nologo -clp:NoSummary stubs/CoreService/CoreService.vbproj
 
 pids=()
 trap 'kill "${pids[@]}" 2>/dev/null || true' EXIT
