@@ -61,7 +61,8 @@ Public Class CoreClientTests
 
     Private Sub StartClient(Subscribed As Boolean)
         StartClient(Subscribed, EncryptSerial("SN-1001", RenleTro.Password.Get()))
-        If Subscribed Then Assert.True(Eventually(Function() StatusChanges.Contains(True)))
+        ' Connected, and idle once the station status that follows each login has arrived.
+        If Subscribed Then Assert.True(Eventually(Function() StatusChanges.Contains(True) AndAlso Service.StatusReports.Count > 0))
     End Sub
 
     <Fact>
@@ -69,10 +70,14 @@ Public Class CoreClientTests
         StartClient(False)
         Assert.True(Eventually(Function() AuthChanges.Contains(ErrorCode.NOT_SUBSCRIBED)))
         Assert.False(Client.IsConnected)
-        Dim reply As TagInfoResponse = Nothing
-        Assert.False(Client.GetTagInfoByTID(KnownTID, reply))
-        Assert.Equal(ErrorCode.AUTHENTICATION_FAILURE, reply.ErrCode)
-        Assert.Equal("Core service is not connected.", reply.ErrMsg)
+        Dim tagReply As TagInfoResponse = Nothing, orderReply As CoreOrderResponse = Nothing, fulfilReply As CoreResponse = Nothing
+        Assert.False(Client.GetTagInfoByTID(KnownTID, tagReply))
+        Assert.False(Client.GetOrderInformation("5001", orderReply))
+        Assert.False(Client.LogOrderFulfillment(New GalaxyOrder With {.CustOrderNumber = 5001}, fulfilReply))
+        For Each reply As CoreMessage In {tagReply, orderReply, fulfilReply}
+            Assert.Equal(ErrorCode.AUTHENTICATION_FAILURE, reply.ErrCode)
+            Assert.Equal("Core service is not connected.", reply.ErrMsg)
+        Next
         Assert.DoesNotContain(True, StatusChanges)
     End Sub
 
@@ -140,7 +145,6 @@ Public Class CoreClientTests
     <Fact>
     Public Sub Reconnect_AfterTheServiceCameBack()
         StartClient(True)
-        Assert.True(Eventually(Function() Service.StatusReports.Count > 0))
         Thread.Sleep(500) ' the client now idles in its long wait: only the failed call tells it
         Service.Stop()
         Dim reply As TagInfoResponse = Nothing
