@@ -201,6 +201,7 @@ Public Class ReaderTests
             Assert.True(Rig.Comm.GetCurrentTemperature(Temp))
             Assert.InRange(Temp, 1, 80)
             Assert.True(Rig.Comm.GetReaderStatistics(StatisticsFlag.Temperature, Stat))
+            Assert.Equal(Temp, Stat)
             Assert.True(Rig.Comm.GetAvailableProtocols(Protocols))
             Assert.Contains(ApplicationProtocol.Gen2, Protocols)
             Assert.True(Rig.Comm.GetAvailableRegions(Regions))

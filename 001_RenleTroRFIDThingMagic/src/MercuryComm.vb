@@ -2015,6 +2015,12 @@ Public Class MercuryComm
         Cmd.Payload = Payload.ToArray
 
         If TxCmdRxRsp(Cmd, ReceivedFrame) Then
+            If Not ReceivedFrame Is Nothing Then
+                ' The reply repeats the option and flag bytes, then the statistic's value.
+                If ReceivedFrame.Payload.Length = 3 Then
+                    Value = ReceivedFrame.Payload(2)
+                End If
+            End If
             OpSucess = (ReceivedFrame.Status = StatusCode.Success)
 
         End If

@@ -94,6 +94,10 @@ Public Class frmMain
     Protected Overrides Sub OnLoad(e As EventArgs)
         MyBase.OnLoad(e)
 
+        ' Mono does not keep the designer's z-order here, so the status panel would cover the menu
+        ' button and it could be neither seen nor clicked.
+        btnMenu.BringToFront()
+
         'Add the front-end version to the title bar.
         Me.Text &= " v" & My.Application.Info.Version.ToString()
 
