@@ -20,6 +20,17 @@ Public Class CoreMessageTests
     End Sub
 
     <Theory>
+    <InlineData(ErrorCode.OK, False, False)>
+    <InlineData(ErrorCode.TX_ERROR, True, True)>
+    <InlineData(ErrorCode.NOT_SUBSCRIBED, True, False)>
+    Public Sub ErrorFlags_FollowTheCode(Code As ErrorCode, IsError As Boolean, IsTxError As Boolean)
+        Dim reply As New CoreResponse(Code, "")
+        Assert.Equal(IsError, reply.IsError)
+        Assert.Equal(Not IsError, reply.Success)
+        Assert.Equal(IsTxError, reply.IsTxError)
+    End Sub
+
+    <Theory>
     <InlineData("urn:epc:tag:sgtin-96:3.0614141.812345.6789", "3074257BF7194E4000001A85")>
     <InlineData("E2801105200074A10000A001", "E2801105200074A10000A001")>
     <InlineData("no tag", "no tag")>

@@ -62,7 +62,7 @@ Public Class CorePalletTests
         Assert.All(order.ItemList, Sub(i) Assert.Equal(0, i.QtyScanned))
     End Sub
 
-    ''' <summary>Item A is picked 2, item B 1: the states follow the scans against PickQty.</summary>
+    ''' <summary>Item A is picked 2, item B 1: the states follow the scans against PickQty; a tag past it is an overage (3).</summary>
     <Theory>
     <InlineData(0, 0, False, False, 3)>
     <InlineData(1, 1, False, False, 1)>
@@ -73,7 +73,7 @@ Public Class CorePalletTests
         Dim order = NewOrder()
         Dim group As New PalletGroup(order)
         For i = 1 To ScansA
-            Assert.Equal(0, Add(group, EpcItemA, "A" & i))
+            Assert.Equal(If(i > 2, 3, 0), Add(group, EpcItemA, "A" & i))
         Next
         For i = 1 To ScansB
             Assert.Equal(0, Add(group, EpcItemB, "B" & i))

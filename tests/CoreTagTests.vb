@@ -15,6 +15,7 @@ Public Class CoreTagTests
         Assert.Equal("urn:epc:tag:sgtin-96:3.0614141.812345.6789", obs.TagAsString)
         Assert.Equal(80614141123458UL, obs.GTINVal)
         Assert.Equal(CorePalletTests.EpcItemA, obs.EPCData)
+        Assert.Equal(80614141123458UL, obs.Clone().GTINVal)
     End Sub
 
     ''' <summary>Text, a short hex and a TID (header E2) stay as given.</summary>

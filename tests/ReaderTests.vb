@@ -52,14 +52,15 @@ Public Class ReaderTests
             Assert.True(Rig.Comm.GetNumberTagsInBuffer(InBuffer))
             Assert.Equal(0, InBuffer)
 
-            Assert.True(Rig.Comm.ReadTagMultipleWithData(AntennaSelection.DEFAULT_ANTENNAS, MemoryBank.TID, 0, 6, 20, Count))
+            ' A search longer than the 2500 ms reply allowance is waited out.
+            Assert.True(Rig.Comm.ReadTagMultipleWithData(AntennaSelection.DEFAULT_ANTENNAS, MemoryBank.TID, 0, 6, 3000, Count))
             Assert.Equal(4, CInt(Count))
             Assert.True(Rig.Comm.GetTagsInBuffer(MetaDataFlags.SearchFlag_TagType, Tags))
             Assert.Equal(AllTIDs, Tags.Select(Function(T) T.EPCTID).ToArray())
             Assert.Equal(AllEPCs, Tags.Select(Function(T) T.EPCData).ToArray())
 
             Rig.Comm.ClearTagBuffer()
-            Assert.True(Rig.Comm.ReadTagMultipleWithTagFilterWithData(AntennaSelection.DEFAULT_ANTENNAS, EpcFilter(EPC2), 0, 20, Count))
+            Assert.True(Rig.Comm.ReadTagMultipleWithTagFilterWithData(AntennaSelection.DEFAULT_ANTENNAS, EpcFilter(EPC2), 0, 3000, Count))
             Assert.Equal(1, CInt(Count))
             Rig.Comm.GetTagsInBuffer(MetaDataFlags.SearchFlag_TagType, Tags)
             Assert.Equal(EPC2, Tags.Single().EPCData)

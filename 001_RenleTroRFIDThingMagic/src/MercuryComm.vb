@@ -414,7 +414,7 @@ Public Class MercuryComm
             Throw New InvalidOpException("Already Connected")
         End If
 
-        _mProtocol.Open(mPortName, mBaudRate, System.IO.Ports.Parity.None, 8, System.IO.Ports.StopBits.One)
+        _mProtocol.Open(mPortName, mBaudRate, mParity, mDataBits, mStopBits, mHandShake)
         Dim conn As Boolean = BeginConnection()
 
     End Sub
@@ -957,7 +957,7 @@ Public Class MercuryComm
 
         Cmd.Payload = Payload.ToArray
 
-        If TxCmdRxRsp(Cmd, ReceivedFrame, MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
+        If TxCmdRxRsp(Cmd, ReceivedFrame, Timeout_ms + MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
             If Not ReceivedFrame Is Nothing Then
                 If ReceivedFrame.Payload.Length >= 1 Then
                     NumTagsRead = ReceivedFrame.Payload(0)
@@ -996,7 +996,7 @@ Public Class MercuryComm
         End If
         Cmd.Payload = Payload.ToArray
 
-        If TxCmdRxRsp(Cmd, ReceivedFrame) Then
+        If TxCmdRxRsp(Cmd, ReceivedFrame, Timeout_ms + MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
             If ReceivedFrame IsNot Nothing Then
                 ' Module version for M5e expects the error not have payload
                 ' and ignores the tagscount return value. M6e used 1 vs. 0
@@ -1055,7 +1055,7 @@ Public Class MercuryComm
 
         Cmd.Payload = Payload.ToArray
 
-        If TxCmdRxRsp(Cmd, ReceivedFrame) Then
+        If TxCmdRxRsp(Cmd, ReceivedFrame, Timeout_ms + MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
             If ReceivedFrame IsNot Nothing Then
                 ' Check for correct size
                 If ReceivedFrame.Payload.Length = (2 + (WordCount * 2)) Then
@@ -1226,7 +1226,7 @@ Public Class MercuryComm
 
         Cmd.Payload = Payload.ToArray
 
-        If TxCmdRxRsp(Cmd, ReceivedFrame) Then
+        If TxCmdRxRsp(Cmd, ReceivedFrame, Timeout_ms + MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
             OpSucess = (ReceivedFrame.Status = StatusCode.Success)
         End If
         Return (OpSucess)
@@ -1331,7 +1331,7 @@ Public Class MercuryComm
 
         Cmd.Payload = Payload.ToArray
 
-        If TxCmdRxRsp(Cmd, ReceivedFrame) Then
+        If TxCmdRxRsp(Cmd, ReceivedFrame, Timeout_ms + MercuryApi.DEFAULT_MERCURY_RSP_TIMEOUT_ms) Then
             OpSucess = (ReceivedFrame.Status = StatusCode.Success)
         End If
         Return OpSucess

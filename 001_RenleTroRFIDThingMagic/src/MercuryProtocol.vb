@@ -24,8 +24,8 @@ Public Class MercuryProtocol
         mStream = Stream
     End Sub
 
-    Public Sub Open(ByVal PortName As String, ByVal Baud As Integer, ByVal Parity As IO.Ports.Parity, ByVal DataBits As Integer, ByVal StopBits As IO.Ports.StopBits)
-        Dim Port As New IO.Ports.SerialPort(PortName, Baud, Parity, DataBits, StopBits)
+    Public Sub Open(ByVal PortName As String, ByVal Baud As Integer, ByVal Parity As IO.Ports.Parity, ByVal DataBits As Integer, ByVal StopBits As IO.Ports.StopBits, Optional ByVal HandShake As IO.Ports.Handshake = IO.Ports.Handshake.None)
+        Dim Port As New IO.Ports.SerialPort(PortName, Baud, Parity, DataBits, StopBits) With {.Handshake = HandShake}
         Port.Open()
         Open(New SerialStreamIO(Port))
     End Sub

@@ -451,7 +451,7 @@ Public Class frmMain
                     Exit Try
                 End If
 
-                Dim fs As DialogResult = MessageBox.Show("The passcode entered is not valid.", "Invalid Passcode", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
+                Dim fs As DialogResult = MessageBox.Show("The passcode entered is not valid.", "Invalid Passcode", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Try
 
             End If

@@ -23,6 +23,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     Private m_SwDb As ActivationToken 'Authentication token
 
     Private m_CoreAuthRsp As New CoreAuthResponse(ErrorCode.CONNECTING, "")
+    Private ReadOnly m_AuthLock As New Object 'guards m_CoreAuthRsp, which Login replaces
     Private m_AuthToken As String 'Authentication token for lifespan of client connection.
     Private m_LastErrCode As ErrorCode = ErrorCode.CONNECTING 'last message from the service
     Private m_LastErrMsg As String = ""
@@ -327,6 +328,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                                     tm = Stopwatch.StartNew
                                 Else
                                     connected = True
+                                    m_UpTime = DateTime.Now
 
                                     ' Setting the event makes the next pass send the current
                                     ' station status over the new session.
@@ -376,9 +378,9 @@ Public Class CoreClientControl : Inherits ThreadManager
     ''' <returns></returns>
     Private Function ConfirmAuth() As Boolean
 
-        ' m_CoreAuthRsp starts as a CONNECTING response so this lock and the one in Login have an
-        ' object before the first login.
-        SyncLock m_CoreAuthRsp
+        ' m_CoreAuthRsp starts as a CONNECTING response, so it reads as not authenticated before
+        ' the first login.
+        SyncLock m_AuthLock
             Return If(m_CoreAuthRsp Is Nothing, False, m_CoreAuthRsp.Success)
         End SyncLock
     End Function
@@ -448,7 +450,7 @@ Public Class CoreClientControl : Inherits ThreadManager
             ' only when the code changes.
             Dim loginRspType As ErrorCode = m_CoreAuthRsp.ErrCode
 
-            SyncLock m_CoreAuthRsp
+            SyncLock m_AuthLock
                 m_CoreAuthRsp = m_Client.AuthenticateStation(m_SwDb)
 
                 rtnVal = m_CoreAuthRsp.Success

@@ -67,7 +67,7 @@ Public MustInherit Class CoreMessage
 
     Public ReadOnly Property IsTxError() As Boolean
         Get
-            Return (If(ErrCode < ErrorCode.TX_ERROR, 1, 0) = ErrorCode.TX_ERROR)
+            Return (ErrCode = ErrorCode.TX_ERROR)
         End Get
     End Property
 

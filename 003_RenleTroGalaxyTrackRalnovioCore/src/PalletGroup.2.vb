@@ -137,7 +137,7 @@ Public Class PalletGroup
                     ' Writes onto the caller's TagObservation object, not a copy.
                     TagObs.PickListNumber = mCurOrder.PickListNumber
                     TagObs.ItemNumber = ItemNumber
-                    RetVal = 0
+                    RetVal = If(CurItemQty.IsOver, 3, 0)
                 End If
             End If
 

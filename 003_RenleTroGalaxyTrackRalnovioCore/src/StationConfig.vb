@@ -241,7 +241,7 @@ Public Class StationStatus
     End Sub
 
     Public Overrides Function ToString() As String
-        Return String.Format("Enabled:[{0}] On-Line:[{1}] Running:[{2}]", If(IsOnLine, "Y", "N"), If(IsEnabled, "Y", "N"), If(IsRunning, "Y", "N"))
+        Return String.Format("Enabled:[{0}] On-Line:[{1}] Running:[{2}]", If(IsEnabled, "Y", "N"), If(IsOnLine, "Y", "N"), If(IsRunning, "Y", "N"))
     End Function
 #End Region
 

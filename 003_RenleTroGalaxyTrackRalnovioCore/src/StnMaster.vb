@@ -311,7 +311,7 @@ Public Class StationMaster
    ''' </summary>
    ''' <returns>The formatted String.</returns>
    Public Overrides Function ToString() As String
-      Return String.Format("Reader Config [{0}/{1}] IP {2}, SW {3}, Creation {4:g}", Name, Description, IPAddress, SoftwareVersion, CreationDate.ToString)
+      Return String.Format("Reader Config [{0}/{1}] IP {2}, SW {3}, Creation {4:g}", Name, Description, IPAddress, SoftwareVersion, CreationDate)
    End Function
    '-----------------------------------------------------------------------------------------------------------------------------
    ''' <summary>

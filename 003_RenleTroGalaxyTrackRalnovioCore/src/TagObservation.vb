@@ -180,11 +180,12 @@ Imports RenleTro.RFID.EPCglobal.TDS
 
     Public Function Clone() As TagObservation
         ' Fields are copied directly without going through the EPCData setter, so the raw EPC
-        ' text is not parsed again.
+        ' text is not parsed again; the clone shares the parsed tag.
         Dim X As TagObservation = New TagObservation
         X.IdentKey = Me.IdentKey
         X.Timestamp = Me.Timestamp
         X.mEPCData = Me.mEPCData
+        X.mTagId = Me.mTagId
         X.TagTID = Me.TagTID
         X.StationName = Me.StationName
         X.ReaderId = Me.ReaderId
