@@ -47,12 +47,12 @@ Namespace My
     End Class
 End Namespace
 
-Namespace Global.App.Singletons
+Namespace My
     
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
      Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
-    Friend Module SettingsAccessor
+    Friend Module MySettingsProperty
         
         <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
         Friend ReadOnly Property Settings() As Global.RenleTro.GalaxyTrack.Ralnovio.Core.My.MySettings
