@@ -12,7 +12,7 @@ Public Class CoreClientControl : Inherits ThreadManager
 
     Private Const PING_INTERVAL As Integer = 5000 'mS between Hello service request messages.
 
-    Private Const REFUIRE_INTERVAL As Integer = 60000 '1 minute
+    Private Const STATUS_SEND_INTERVAL As Integer = 60000 '1 minute
     Private Const STATUS_LED_INTERVAL As Integer = 1440000 '24 minutes, 1/60th the screen saver refresh interval of 1 day.
 
     Private m_RetryInterval As Integer = CONNECTION_RETRY 'mS to wait before the next login attempt
@@ -20,7 +20,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     Private m_EndPointName As String = "" 'NetTcpEndpoint Alphabetical index
 
     Private m_Client As CoreClient = Nothing 'Service Client Object
-    Private m_SwDb As ActivationToken 'Authentication token
+    Private m_ActivationToken As ActivationToken 'Activation key and software version sent on every login
 
     Private m_CoreAuthRsp As New CoreAuthResponse(ErrorCode.CONNECTING, "")
     Private ReadOnly m_AuthLock As New Object 'guards m_CoreAuthRsp, which Login replaces
@@ -44,7 +44,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     'Suspend exchanges between service and client
     Private SoftwareLockOutEvent As New ManualResetEvent(False)
 
-    'Send Station Refuire to Server once.
+    'Send the station status to the server once.
     Private StationStatusEvent As New ManualResetEvent(False)
 
 #End Region
@@ -57,22 +57,22 @@ Public Class CoreClientControl : Inherits ThreadManager
         MyBase.New()
 
         ' The decrypted key and software version are sent on every login.
-        m_SwDb = New ActivationToken(DecryptSerialNumber(SerialNumber), SoftwareVersion)
+        m_ActivationToken = New ActivationToken(DecryptSerialNumber(SerialNumber), SoftwareVersion)
         m_EndPointName = EndPointName
         m_Client = New CoreClient(m_EndPointName)
 
     End Sub
 
-    Private Function DecryptSerialNumber(ByVal ServerReply As String) As String
+    Private Function DecryptSerialNumber(ByVal SerialNumber As String) As String
 
         Dim retVal As String = Nothing
 
         Try
             ' On failure the error is logged and Nothing is returned, so the activation key is
             ' Nothing.
-            retVal = AES.DecryptString(Password.Get, ServerReply)
+            retVal = AES.DecryptString(Password.Get, SerialNumber)
         Catch ex As Exception
-            Logger.Log(Logger.LogLevel.Error, "010-202: CoreClient.DecrypteNonce() failure. ""{0}"". {1}", ServerReply, ex.Message)
+            Logger.Log(Logger.LogLevel.Error, "010-202: CoreClient.DecrypteNonce() failure. ""{0}"". {1}", SerialNumber, ex.Message)
         End Try
 
         Return retVal
@@ -90,7 +90,7 @@ Public Class CoreClientControl : Inherits ThreadManager
         m_EndPointName = EndPointName
 
         ' Endpoint and key take effect when ThreadMain sees RestartEvent and reconnects.
-        m_SwDb.Key = DecryptSerialNumber(SerialNumber)
+        m_ActivationToken.Key = DecryptSerialNumber(SerialNumber)
 
         RestartEvent.Set()
 
@@ -342,7 +342,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                     Else
                         If StationStatusEvent.WaitOne(0, False) Then
                             StationStatusEvent.Reset()
-                            RefuireStationStatus()
+                            SendStationStatus()
                         End If
                         ' While connected, an unsignalled wait times out after 24 minutes and
                         ' triggers a periodic status send.
@@ -355,7 +355,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                     ' While not connected the loop pulses at MAIN_PULSE, woken only by a restart or stop.
                     If WaitHandle.WaitAny(If(connected, waitHandles, {RestartEvent, ThreadStopEvent}), If(connected, secondary_pulse, MAIN_PULSE), False) = WaitHandle.WaitTimeout Then
                         If IsConnected Then
-                            RefuireStationStatus()
+                            SendStationStatus()
                         End If
                     End If
 
@@ -451,7 +451,7 @@ Public Class CoreClientControl : Inherits ThreadManager
             Dim loginRspType As ErrorCode = m_CoreAuthRsp.ErrCode
 
             SyncLock m_AuthLock
-                m_CoreAuthRsp = m_Client.AuthenticateStation(m_SwDb)
+                m_CoreAuthRsp = m_Client.AuthenticateStation(m_ActivationToken)
 
                 rtnVal = m_CoreAuthRsp.Success
 
@@ -481,7 +481,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     End Function
 
 
-    Private Sub RefuireStationStatus()
+    Private Sub SendStationStatus()
         Try
 
             If ConfirmAuth() Then
