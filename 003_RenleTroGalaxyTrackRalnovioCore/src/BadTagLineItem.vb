@@ -16,14 +16,10 @@ Public Class BadTagLineItem
     Public Sub New(ByVal TagId As String, ByVal ErrMsg As String)
         mTagId = TagId
         Dim RfidTag As EPCEncoding = Nothing
-        Dim Success = SerializationHelper.CreateTag(TagId, RfidTag)
+        SerializationHelper.CreateTag(TagId, RfidTag)
 
         If (RfidTag IsNot Nothing) Then
-            If (TypeOf RfidTag Is SGTIN96) Then
-                mTagId = SerializationHelper.WriteTag(RfidTag)
-            Else
-                mTagId = SerializationHelper.WriteTag(RfidTag)
-            End If
+            mTagId = SerializationHelper.WriteTag(RfidTag)
         End If
 
         mErrMsg = ErrMsg

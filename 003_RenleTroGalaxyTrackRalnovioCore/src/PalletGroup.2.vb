@@ -129,15 +129,15 @@ Public Class PalletGroup
                 If (mCurOrder.ContainsItem(TagObs.GTINVal)) Then
 
                     mPalletLineItems.Add(TagObs.TagTID, TagObs)
-                    Dim CurItemQty = mCurOrder.GetItem(TagObs.GTINVal)
+                    Dim CurItem = mCurOrder.GetItem(TagObs.GTINVal)
                     ' Each accepted tag adds exactly one, so an item's QtyScanned equals the
                     ' accepted tags for its GTIN since the last Clear.
-                    CurItemQty.QtyScanned += 1
+                    CurItem.QtyScanned += 1
                     ItemNumber = mCurOrder.GetItem(TagObs.GTINVal).ItemNumber
                     ' Writes onto the caller's TagObservation object, not a copy.
                     TagObs.PickListNumber = mCurOrder.PickListNumber
                     TagObs.ItemNumber = ItemNumber
-                    RetVal = If(CurItemQty.IsOver, 3, 0)
+                    RetVal = If(CurItem.IsOver, 3, 0)
                 End If
             End If
 

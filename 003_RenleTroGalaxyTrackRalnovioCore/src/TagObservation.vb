@@ -113,9 +113,9 @@ Imports RenleTro.RFID.EPCglobal.TDS
         Get
             Dim g = SGTIN96Tag
             If g IsNot Nothing Then
-                ' The full GTIN goes through its string form into an unsigned 64-bit number.
+                ' The full GTIN's digits are read as an unsigned 64-bit number.
                 ' CULng throws if that text is not a whole number in range.
-                Return CULng(Conversion.ToFullGTIN(g.CompanyPrefix, g.ItemRef, True).ToString())
+                Return CULng(Conversion.ToFullGTIN(g.CompanyPrefix, g.ItemRef, True))
             Else
                 ' Zero means there is no tag or the tag is not an SGTIN-96.
                 Return 0
