@@ -243,7 +243,7 @@ Public Class StationMaster
    End Sub
    '-----------------------------------------------------------------------------------------------------------------------------
    ''' <summary>
-   ''' Create a new Readerummary object with the specified error code and message.
+   ''' Create a new StationMaster object with the specified error code and message.
    ''' </summary>
    ''' <param name="ErrCode"></param>
    ''' <param name="ErrMsg"></param>
@@ -255,7 +255,7 @@ Public Class StationMaster
    End Sub
    '-----------------------------------------------------------------------------------------------------------------------------
    ''' <summary>
-   ''' Create a new Readerummary object with the specified name, description and IP address.
+   ''' Create a new StationMaster object with the specified name, description and IP address.
    ''' </summary>
    ''' <param name="Name">The unique of this reader.</param>
    ''' <param name="Description">The description for this reader.</param>
