@@ -172,8 +172,8 @@ Public Class SleeveScanTests
         Open(Subscribed)
 
         Assert.True(WaitFor(Function() UI(Function() Main.lblRFIDCoreStatus.Text) = CoreText))
-        Assert.Equal("RFID localhost:" & ReaderPort, UI(Function() Main.lblFIDStatus.Text))
-        Assert.Equal(Color.Green, UI(Function() Main.lblFIDStatus.BackColor))
+        Assert.Equal("RFID localhost:" & ReaderPort, UI(Function() Main.lblRFIDStatus.Text))
+        Assert.Equal(Color.Green, UI(Function() Main.lblRFIDStatus.BackColor))
         Assert.Equal(If(Subscribed, Color.Green, Color.Red), UI(Function() Main.lblRFIDCoreStatus.BackColor))
         Assert.Equal(Subscribed, WaitFor(Function() UI(Function() Main.btnScan.Enabled), 3))
     End Sub
@@ -230,7 +230,7 @@ Public Class SleeveScanTests
         Dim other = StartReader(OtherReaderPort)
         Try
             Open()
-            Assert.True(WaitFor(Function() UI(Function() Main.lblFIDStatus.BackColor) = Color.Green))
+            Assert.True(WaitFor(Function() UI(Function() Main.lblRFIDStatus.BackColor) = Color.Green))
 
             EnterOptions("2580")
             Dim dlg = OpenForm(Of frmOptions)()
@@ -241,7 +241,7 @@ Public Class SleeveScanTests
                 End Sub)
 
             ' The reader is reconnected at the new address and runs at the new power.
-            Assert.True(WaitFor(Function() UI(Function() Main.lblFIDStatus.Text = "RFID localhost:" & OtherReaderPort AndAlso Main.lblFIDStatus.BackColor = Color.Green)))
+            Assert.True(WaitFor(Function() UI(Function() Main.lblRFIDStatus.Text = "RFID localhost:" & OtherReaderPort AndAlso Main.lblRFIDStatus.BackColor = Color.Green)))
             Assert.True(WaitFor(Function() ReadPowerAt(OtherReaderPort) = 2500))
             AppConfigControl.Load()
             Assert.Equal("localhost:" & OtherReaderPort, AppConfigControl.ApplicationOptions.ReaderAddress)

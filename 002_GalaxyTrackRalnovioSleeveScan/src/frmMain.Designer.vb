@@ -25,7 +25,7 @@ Partial Class frmMain
         Me.components = New System.ComponentModel.Container()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain))
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
-        Me.lblFIDStatus = New System.Windows.Forms.Label()
+        Me.lblRFIDStatus = New System.Windows.Forms.Label()
         Me.lblRFIDCoreStatus = New System.Windows.Forms.Label()
         Me.btnScan = New System.Windows.Forms.Button()
         Me.lblTagId = New System.Windows.Forms.Label()
@@ -71,7 +71,7 @@ Partial Class frmMain
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 50.0!))
         Me.TableLayoutPanel1.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Absolute, 29.0!))
-        Me.TableLayoutPanel1.Controls.Add(Me.lblFIDStatus, 3, 0)
+        Me.TableLayoutPanel1.Controls.Add(Me.lblRFIDStatus, 3, 0)
         Me.TableLayoutPanel1.Controls.Add(Me.lblRFIDCoreStatus, 2, 0)
         Me.TableLayoutPanel1.Location = New System.Drawing.Point(1, 2)
         Me.TableLayoutPanel1.Name = "TableLayoutPanel1"
@@ -80,18 +80,18 @@ Partial Class frmMain
         Me.TableLayoutPanel1.Size = New System.Drawing.Size(800, 41)
         Me.TableLayoutPanel1.TabIndex = 10
         '
-        'lblFIDStatus
+        'lblRFIDStatus
         '
-        Me.lblFIDStatus.AutoSize = True
-        Me.lblFIDStatus.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.lblFIDStatus.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.lblFIDStatus.Font = New System.Drawing.Font("Microsoft Sans Serif", 18.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblFIDStatus.Location = New System.Drawing.Point(452, 4)
-        Me.lblFIDStatus.Name = "lblFIDStatus"
-        Me.lblFIDStatus.Size = New System.Drawing.Size(23, 32)
-        Me.lblFIDStatus.TabIndex = 15
-        Me.lblFIDStatus.Text = "*"
-        Me.lblFIDStatus.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        Me.lblRFIDStatus.AutoSize = True
+        Me.lblRFIDStatus.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
+        Me.lblRFIDStatus.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.lblRFIDStatus.Font = New System.Drawing.Font("Microsoft Sans Serif", 18.0!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblRFIDStatus.Location = New System.Drawing.Point(452, 4)
+        Me.lblRFIDStatus.Name = "lblRFIDStatus"
+        Me.lblRFIDStatus.Size = New System.Drawing.Size(23, 32)
+        Me.lblRFIDStatus.TabIndex = 15
+        Me.lblRFIDStatus.Text = "*"
+        Me.lblRFIDStatus.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         '
         'lblRFIDCoreStatus
         '
@@ -368,7 +368,7 @@ Partial Class frmMain
     Friend WithEvents PictureBox1 As PictureBox
     Friend WithEvents picApexLogo As PictureBox
     Friend WithEvents TableLayoutPanel1 As TableLayoutPanel
-    Friend WithEvents lblFIDStatus As Label
+    Friend WithEvents lblRFIDStatus As Label
     Friend WithEvents lblRFIDCoreStatus As Label
     Friend WithEvents btnScan As Button
     Friend WithEvents lblTagId As Label

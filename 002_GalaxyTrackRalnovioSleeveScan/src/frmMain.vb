@@ -57,7 +57,7 @@ Public Class frmMain
     ''' <summary>
     ''' Returns true if the connection to the Core server exists.
     ''' </summary>
-    Private ReadOnly Property MXeConnected() As Boolean
+    Private ReadOnly Property CoreConnected() As Boolean
         Get
             If (mvarCoreControl IsNot Nothing) Then Return mvarCoreControl.IsConnected
             Return False
@@ -65,12 +65,11 @@ Public Class frmMain
     End Property
 
     ''' <summary>
-    ''' True only when the reader's low-level loop runs and the Core server is connected. Despite
-    ''' its name, MXeConnected reports the Core link, not the reader.
+    ''' True only when the reader's low-level loop runs and the Core server is connected.
     ''' </summary>
     Private Function MXeIsReady() As Boolean
         If (MXeLowlevelState = True) Then
-            Return MXeConnected
+            Return CoreConnected
         End If
         Return False
     End Function
@@ -232,9 +231,9 @@ Public Class frmMain
 #End Region
 
 #Region "CoreClientControl Events"
-    Private Sub MXeCoreStatusChangedHandler(myMxe As Object, newstatus As Boolean)
+    Private Sub CoreStatusChangedHandler(sender As Object, newstatus As Boolean)
         If (InvokeRequired) Then
-            BeginInvoke(New CoreClientControl.ConnectionStatusChangedDelegate(AddressOf MXeCoreStatusChangedHandler), myMxe, newstatus)
+            BeginInvoke(New CoreClientControl.ConnectionStatusChangedDelegate(AddressOf CoreStatusChangedHandler), sender, newstatus)
             Exit Sub
         End If
 
@@ -267,7 +266,7 @@ Public Class frmMain
         Try
             mvarCoreControl = New CoreClientControl(AppConfigControl.ApplicationOptions.CoreUrl, serialNumber, My.Application.Info.Version.ToString())
 
-            AddHandler mvarCoreControl.ConnectionStatusChanged, AddressOf MXeCoreStatusChangedHandler
+            AddHandler mvarCoreControl.ConnectionStatusChanged, AddressOf CoreStatusChangedHandler
             AddHandler mvarCoreControl.AuthenticationChanged, AddressOf CoreAuthenticationChangedHandler
 
             mvarCoreControl.Connect()
@@ -293,9 +292,9 @@ Public Class frmMain
             ' Core events do not reach the closed form.
             mvarCoreControl.SetStationStatus(False, False)
 
-            Dim blnDisconnected As Boolean = mvarCoreControl.Disconnect(2000)
+            mvarCoreControl.Disconnect(2000)
 
-            RemoveHandler mvarCoreControl.ConnectionStatusChanged, AddressOf MXeCoreStatusChangedHandler
+            RemoveHandler mvarCoreControl.ConnectionStatusChanged, AddressOf CoreStatusChangedHandler
             RemoveHandler mvarCoreControl.AuthenticationChanged, AddressOf CoreAuthenticationChangedHandler
 
         End If
@@ -387,7 +386,7 @@ Public Class frmMain
 
     Private Sub OnStateExitScanRFID()
 
-        Dim blnScanStopped As Boolean = mvarMXeControl.StopRFIDScan(1000)
+        mvarMXeControl.StopRFIDScan(1000)
 
         btnScan.Text = "Scan Orders"
     End Sub
@@ -404,9 +403,9 @@ Public Class frmMain
             strReaderAddress = mvarMXeControl.ReaderAddress
         End If
 
-        lblFIDStatus.Text = "RFID " & strReaderAddress
-        lblFIDStatus.ForeColor = If(blnConnected, Color.White, Color.Yellow)
-        lblFIDStatus.BackColor = If(blnConnected, Color.Green, Color.Red)
+        lblRFIDStatus.Text = "RFID " & strReaderAddress
+        lblRFIDStatus.ForeColor = If(blnConnected, Color.White, Color.Yellow)
+        lblRFIDStatus.BackColor = If(blnConnected, Color.Green, Color.Red)
 
     End Sub
 
@@ -420,8 +419,7 @@ Public Class frmMain
             blnConnected = mvarCoreControl.IsConnected
         End If
 
-        Dim strText As String = "Core " & message
-        lblRFIDCoreStatus.Text = strText
+        lblRFIDCoreStatus.Text = "Core " & message
         lblRFIDCoreStatus.ForeColor = If(blnConnected, Color.White, Color.Yellow)
         lblRFIDCoreStatus.BackColor = If(blnConnected, Color.Green, Color.Red)
 
@@ -451,7 +449,7 @@ Public Class frmMain
                     Exit Try
                 End If
 
-                Dim fs As DialogResult = MessageBox.Show("The passcode entered is not valid.", "Invalid Passcode", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                MessageBox.Show("The passcode entered is not valid.", "Invalid Passcode", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Exit Try
 
             End If
@@ -483,12 +481,9 @@ Public Class frmMain
 
             Try
                 Dim dblOldReadPower As Double = AppConfigControl.ApplicationOptions.ReadPower
-                Dim strOldReaderAddress As String = AppConfigControl.ApplicationOptions.ReaderAddress
-                Dim strOldCoreUrl As String = AppConfigControl.ApplicationOptions.CoreUrl
-                Dim intOldMaxLogSize As Integer = CInt(AppConfigControl.ApplicationOptions.MaxLogSize)
 
                 ' The reader checks below run whatever the dialog result is.
-                Dim dlgResult As DialogResult = dlgOptions.ShowDialog()
+                dlgOptions.ShowDialog()
 
                 ' MXeIsReady is also false while the Core is offline, so a Core outage forces a
                 ' reader reconnect here too.
