@@ -76,7 +76,7 @@ Public Class MercuryComm
 
     Public Sub New()
         ' Defaults are 115200 baud, 8 data bits, no parity, one stop bit and no handshaking.
-        mBaudRate = 115200
+        mBaudRate = BaudRates.Baud115200
         mParity = IO.Ports.Parity.None
         mDataBits = 8
         mStopBits = IO.Ports.StopBits.One
@@ -342,9 +342,9 @@ Public Class MercuryComm
                     ' If the configured rate is above 9600, the port is dropped to 9600 before the
                     ' firmware is started, and bDoBaudTransition records that the rate must be
                     ' restored after the version and CRC exchanges.
-                    If mBaudRate > 9600 Then ' Boot loader runs at 9600
+                    If mBaudRate > BaudRates.Baud9600 Then ' Boot loader runs at 9600
                         bDoBaudTransition = True
-                        Dim result_SetBaud As Boolean = SetBaudRate(9600)
+                        SetBaudRate(BaudRates.Baud9600)
                     End If
 
                     ' This runs whatever the configured rate. When it finishes, every later
@@ -357,16 +357,16 @@ Public Class MercuryComm
                 ' This follows GetBootLoaderVersion, as the VerifyImageCRC summary requires.
                 VerifyImageCRC()
                 If bDoBaudTransition Then
-                    Dim result_SetBaud As Boolean = SetBaudRate(mBaudRate)
+                    SetBaudRate(mBaudRate)
                 End If
                 ' Store list of available Region Codes for later use
                 GetAvailableRegions(mAvailableRegions)
                 ' And the current region
-                Dim b_Reg As Boolean = GetCurrentRegion(mCurrentRegion)
+                GetCurrentRegion(mCurrentRegion)
                 ' Store Min/Max Read Power for later use
-                Dim b_P As Boolean = GetReadTxPower(0, mMaxTxPower_cdBm, mMinTxPower_cdBm)
+                GetReadTxPower(0, mMaxTxPower_cdBm, mMinTxPower_cdBm)
                 ' Store read serial number
-                Dim result_GetSN As Boolean = GetSerialNumber(mReaderSerialNumber)
+                GetSerialNumber(mReaderSerialNumber)
 
             Else
                 ' :-( Can't do anything more...
@@ -392,13 +392,13 @@ Public Class MercuryComm
         ' restores the stream's own rate afterwards.
         mBaudRate = ByteStreamObject.BaudRate
         _mProtocol.Open(ByteStreamObject)
-        Dim conn As Boolean = BeginConnection()
+        BeginConnection()
 
     End Sub
 
     Public Sub ConnectEthernet(ByVal IPAddress As String, ByVal Port As Integer)
         _mProtocol.OpenEthernet(IPAddress, Port)
-        Dim conn As Boolean = BeginConnection()
+        BeginConnection()
 
     End Sub
 
@@ -415,7 +415,7 @@ Public Class MercuryComm
         End If
 
         _mProtocol.Open(mPortName, mBaudRate, mParity, mDataBits, mStopBits, mHandShake)
-        Dim conn As Boolean = BeginConnection()
+        BeginConnection()
 
     End Sub
 
@@ -1042,7 +1042,6 @@ Public Class MercuryComm
         Dim Cmd As MercuryCmdFrame = New MercuryCmdFrame(MercuryCmds.ReadTagData)
         Dim ReceivedFrame As MercuryRspFrame = Nothing
         Dim Payload As ByteWriter
-        Dim Mem() As UInt16
 
 
         Payload = New ByteWriter(BigEndianMode)
@@ -1062,8 +1061,7 @@ Public Class MercuryComm
                     With New ByteReader(ReceivedFrame.Payload)
                         ' One leading byte is skipped before the words are read.
                         .ReadByte()
-                        Mem = .ReadU16Array(WordCount)
-                        Data = Mem
+                        Data = .ReadU16Array(WordCount)
 
                     End With
                 End If
@@ -1719,9 +1717,9 @@ Public Class MercuryComm
 
         ' All three outputs start as POWER_CENTIDBM_INVALID. They keep that value unless the reply
         ' is exactly 7 bytes: an option byte followed by three 16-bit values.
-        TxPower_cdBm = CType(MercuryApi.POWER_CENTIDBM_INVALID, Int16)
-        MaxTxPower_cdBm = CType(MercuryApi.POWER_CENTIDBM_INVALID, Int16)
-        MinTxPower_cdBm = CType(MercuryApi.POWER_CENTIDBM_INVALID, Int16)
+        TxPower_cdBm = MercuryApi.POWER_CENTIDBM_INVALID
+        MaxTxPower_cdBm = MercuryApi.POWER_CENTIDBM_INVALID
+        MinTxPower_cdBm = MercuryApi.POWER_CENTIDBM_INVALID
 
         Payload = New ByteWriter(BigEndianMode)
         Payload.WriteByte(MercuryApi.OPTION_BYTE_READ_TAG_DATA)
