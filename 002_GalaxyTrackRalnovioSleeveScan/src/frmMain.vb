@@ -38,7 +38,7 @@ Public Class frmMain
             OnStateEntry(CurrentState)
 
         Catch ex As Exception
-            Logger.Log(RenleTro.Logger.LogLevel.Error, "Exception in ChangeState() - {0}", ex)
+            Logger.Log(Logger.LogLevel.Error, "Exception in ChangeState() - {0}", ex)
         End Try
     End Sub
 
