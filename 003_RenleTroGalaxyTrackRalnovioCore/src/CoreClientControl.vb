@@ -12,7 +12,7 @@ Public Class CoreClientControl : Inherits ThreadManager
 
     Private Const PING_INTERVAL As Integer = 5000 'mS between Hello service request messages.
 
-    Private Const STATUS_SEND_INTERVAL As Integer = 60000 '1 minute
+    Private Const REFRESH_INTERVAL As Integer = 60000 '1 minute
     Private Const STATUS_LED_INTERVAL As Integer = 1440000 '24 minutes, 1/60th the screen saver refresh interval of 1 day.
 
     Private m_RetryInterval As Integer = CONNECTION_RETRY 'mS to wait before the next login attempt
@@ -44,7 +44,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     'Suspend exchanges between service and client
     Private SoftwareLockOutEvent As New ManualResetEvent(False)
 
-    'Send the station status to the server once.
+    'Send a station status refresh to the server once.
     Private StationStatusEvent As New ManualResetEvent(False)
 
 #End Region
@@ -342,7 +342,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                     Else
                         If StationStatusEvent.WaitOne(0, False) Then
                             StationStatusEvent.Reset()
-                            SendStationStatus()
+                            RefreshStationStatus()
                         End If
                         ' While connected, an unsignalled wait times out after 24 minutes and
                         ' triggers a periodic status send.
@@ -355,7 +355,7 @@ Public Class CoreClientControl : Inherits ThreadManager
                     ' While not connected the loop pulses at MAIN_PULSE, woken only by a restart or stop.
                     If WaitHandle.WaitAny(If(connected, waitHandles, {RestartEvent, ThreadStopEvent}), If(connected, secondary_pulse, MAIN_PULSE), False) = WaitHandle.WaitTimeout Then
                         If IsConnected Then
-                            SendStationStatus()
+                            RefreshStationStatus()
                         End If
                     End If
 
@@ -481,7 +481,7 @@ Public Class CoreClientControl : Inherits ThreadManager
     End Function
 
 
-    Private Sub SendStationStatus()
+    Private Sub RefreshStationStatus()
         Try
 
             If ConfirmAuth() Then
